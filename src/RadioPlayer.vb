@@ -58,11 +58,12 @@ Public Class RadioPlayer
             If UCase(tmpProcess.ProcessName) = UCase(myExe) Then
                 ' Matches when the window title is contained in the saved title,
                 ' case-insensitively. An empty window title also matches, since InStr returns
-                ' 1 for an empty search string.
-                If 0 < InStr(myTitle, tmpProcess.MainWindowTitle) Then
+                ' 1 for an empty search string. A process without a window has the empty title
+                ' (Mono gives "null" for it).
+                If 0 < InStr(myTitle, If(tmpProcess.MainWindowHandle = IntPtr.Zero, "", tmpProcess.MainWindowTitle)) Then
                     ' Found the process, so stop it
                     tmpProcess.Kill()
-                    tmpProcess.MainModule.Dispose()
+                    tmpProcess.Dispose()
                 End If
             End If
         Next

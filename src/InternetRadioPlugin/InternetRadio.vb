@@ -367,6 +367,16 @@ Namespace InternetRadioPlugin
             Return Load(GUIGraphicsContext.Skin & InternetRadioCommon.ConfigSkin)
         End Function
 
+        ' --- The page was loaded -------------------------------------------
+        Protected Overrides Sub OnPageLoad()
+            ' The name passed by the main window; the placeholder starts a new station
+            labelStatus.Label = LoadParameter
+            myName = LoadParameter
+            myTitle = myCommon.Title(myName)
+            myURL = myCommon.URL(myName)
+            MyBase.OnPageLoad()
+        End Sub
+
         ' --- Clicked on a button -------------------------------------------
         Protected Overrides Sub OnClicked(ByVal controlId As Integer, ByVal control As GUIControl, ByVal actionType As MediaPortal.GUI.Library.Action.ActionType)
             ' An exception in any handler is swallowed so the base OnClicked below still runs.
@@ -527,6 +537,7 @@ Namespace InternetRadioPlugin
 
         ' --- Shows the setup window ----------------------------------------
         Sub ShowPlugin() Implements ISetupForm.ShowPlugin
+            GUIWindowManager.ActivateWindow(InternetRadioCommon.ConfigForm, InternetRadioCommon.NewName)
         End Sub
 
         ' --- Initializes Plugin --------------------------------------------
@@ -560,6 +571,12 @@ Namespace InternetRadioPlugin
             '
             ' Continue
             MyBase.OnClicked(controlId, control, actionType)
+        End Sub
+
+        ' --- The page was loaded -------------------------------------------
+        Protected Overrides Sub OnPageLoad()
+            SetStationList()
+            MyBase.OnPageLoad()
         End Sub
 
         ' --- The page was destroyed ----------------------------------------
