@@ -28,7 +28,7 @@ Public Module Host
 
     ' --- Load the plug-in and open its window as its home button would -
     Public Sub Start(ByVal ConfigFolder As String)
-        GUIGraphicsContext.Skin = AppDomain.CurrentDomain.BaseDirectory & "skin"
+        GUIGraphicsContext.Skin = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "skin")
         Config.Folder = ConfigFolder
         Plugin = New Radio.InternetRadioPlugin()
         Dim myText As String = "", myImage As String = "", myFocus As String = "", myPicture As String = ""
