@@ -1,4 +1,3 @@
-Imports MediaPortal.Configuration
 Imports MediaPortal.Dialogs
 Imports MediaPortal.GUI.Library
 Imports Radio = InternetRadioPlugin.InternetRadioPlugin
@@ -11,7 +10,7 @@ Public Module Host
     Public Plugin As Radio.InternetRadioPlugin
 
     Public Sub Main()
-        Start(Config.Folder)
+        Start()
         Show()
         Dim myLine As String = Console.ReadLine()
         Do Until myLine Is Nothing
@@ -27,9 +26,9 @@ Public Module Host
     End Sub
 
     ' --- Load the plug-in and open its window as its home button would -
-    Public Sub Start(ByVal ConfigFolder As String)
+    ' (the config folder is the stand-in's, by default the program's folder)
+    Public Sub Start()
         GUIGraphicsContext.Skin = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "skin")
-        Config.Folder = ConfigFolder
         Plugin = New Radio.InternetRadioPlugin()
         Dim myText As String = "", myImage As String = "", myFocus As String = "", myPicture As String = ""
         If Plugin.GetHome(myText, myImage, myFocus, myPicture) Then Console.WriteLine("Home: " & myText & " " & myPicture)
@@ -49,7 +48,6 @@ Public Module Host
             Case "click" : myWindow.Click(CInt(myWords(1)))
             Case "menu" : myWindow.ShowContextMenu()
             Case "setup" : Plugin.ShowPlugin()
-            Case Else : Console.WriteLine("Unknown command: " & Command)
         End Select
     End Sub
 
