@@ -38,6 +38,7 @@ Public Class RadioPlayer
         ' The process object is not kept, so StopPlay finds the browser by process name and
         ' window title instead.
         Dim proc As Process = Process.Start(startInfo)
+        proc.Dispose()
         '
         ' Save the title
         myTitle = Title

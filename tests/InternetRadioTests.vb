@@ -150,7 +150,12 @@ Public Class JobTests
         Assert.Equal("?", Window(7283).GetControl(29).Label)
     End Sub
 
-    <Fact> Sub ContextMenuEditsTheStoredStation()
+    <Fact> Sub ContextMenuEditsTheStoredStation_AndMenuOrPlayOnAnEmptyListDoNothing()
+        Dim myOut As New StringWriter()
+        Console.SetOut(myOut)
+        Host("menu", "click 21")
+        Assert.DoesNotContain("Error:", myOut.ToString())
+        Assert.Equal(7382, GUIWindowManager.ActiveWindow.GetID)
         Store("Rock|Rock FM|http://r/", "Jazz|Jazz FM|http://j/")
         Host("select 2", "menu", "click 22", "Smooth")
         Assert.Equal("Jazz", Window(7283).GetControl(29).Label)

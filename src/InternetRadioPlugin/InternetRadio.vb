@@ -587,7 +587,8 @@ Namespace InternetRadioPlugin
 
         ' --- Context menu --------------------------------------------------
         Protected Overrides Sub OnShowContextMenu()
-            ' Load the selected item
+            ' Load the selected item; none is selected when the list is empty
+            If listStations.SelectedListItem Is Nothing Then Exit Sub
             OnConfig(listStations.SelectedListItem.Label)
         End Sub
 
@@ -625,7 +626,8 @@ Namespace InternetRadioPlugin
             Dim myName As String
             Dim myTitle As String
             Dim myURL As String
-            ' Get the station values
+            ' Get the station values; none is selected when the list is empty
+            If listStations.SelectedListItem Is Nothing Then Exit Sub
             myName = listStations.SelectedListItem.Label
             myTitle = myCommon.Title(myName)
             myURL = myCommon.URL(myName)
