@@ -3,7 +3,6 @@ Imports Microsoft.VisualBasic
 Imports MediaPortal.Configuration
 Imports System.Diagnostics
 
-' Package: InternetRadioPlugin
 ''' <summary>
 ''' Plays a station by starting a hidden browser on its URL. Only the title of the last started
 ''' station is kept to find it again.

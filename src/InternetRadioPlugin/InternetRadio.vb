@@ -8,7 +8,6 @@ Imports MediaPortal.Util
 Imports System.Diagnostics
 Imports System.Runtime.InteropServices
 
-' Package: InternetRadioPlugin
 Namespace InternetRadioPlugin
 
     ''' <summary>
