@@ -383,36 +383,31 @@ Namespace InternetRadioPlugin
                 '
                 ' Save
                 '
-                If Not (control Is buttonSave) Then
-                Else
+                If control Is buttonSave Then
                     OnButtonSave()
                 End If
                 '
                 ' Delete
                 '
-                If Not (control Is buttonDelete) Then
-                Else
+                If control Is buttonDelete Then
                     OnButtonDelete()
                 End If
                 '
                 ' Name
                 '
-                If Not (control Is buttonName) Then
-                Else
+                If control Is buttonName Then
                     myName = myCommon.EnterRequest(myName)
                 End If
                 '
                 ' Title
                 '
-                If Not (control Is buttonTitle) Then
-                Else
+                If control Is buttonTitle Then
                     myTitle = myCommon.EnterRequest(myTitle)
                 End If
                 '
                 ' URL
                 '
-                If Not (control Is buttonURL) Then
-                Else
+                If control Is buttonURL Then
                     myURL = myCommon.EnterRequest(myURL)
                 End If
             Catch ex As Exception
@@ -552,19 +547,16 @@ Namespace InternetRadioPlugin
         ' --- Clicked on a button -------------------------------------------
         Protected Overrides Sub OnClicked(ByVal controlId As Integer, ByVal control As GUIControl, ByVal actionType As MediaPortal.GUI.Library.Action.ActionType)
             ' Off Button
-            If Not (control Is buttonOff) Then
-            Else
+            If control Is buttonOff Then
                 OnStop()
             End If
             ' New Button
-            If Not (control Is buttonNew) Then
-            Else
+            If control Is buttonNew Then
                 ' The placeholder name tells the config window to create a new station.
                 OnConfig(InternetRadioCommon.NewName)
             End If
             ' List box
-            If Not (control Is listStations) Then
-            Else
+            If control Is listStations Then
                 OnPlay()
             End If
             '
