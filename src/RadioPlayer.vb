@@ -36,8 +36,7 @@ Public Class RadioPlayer
         startInfo.WindowStyle = ProcessWindowStyle.Hidden
         ' The process object is not kept, so StopPlay finds the browser by process name and
         ' window title instead.
-        Dim proc As Process = Process.Start(startInfo)
-        proc.Dispose()
+        Process.Start(startInfo).Dispose()
         '
         ' Save the title
         myTitle = Title
@@ -48,11 +47,11 @@ Public Class RadioPlayer
     Public Sub StopPlay()
         '
         ' Title exists
+        ' An empty title means nothing has been started since the last stop.
         If myTitle = "" Then Exit Sub
         '
         ' Stop the application
         Dim tmpProcess As Process
-        ' An empty title means nothing has been started since the last stop.
         For Each tmpProcess In Process.GetProcesses
             ' Match the title
             If UCase(tmpProcess.ProcessName) = UCase(myExe) Then
