@@ -78,12 +78,12 @@ Namespace InternetRadioPlugin
         ' >>> PROPERTIES
         '
         ' --- Return the translated text ------------------------------------
-        Default Public ReadOnly Property Text(ByVal Val As String) As String
+        Default Public ReadOnly Property Text(ByVal Key As String) As String
             Get
                 ' When a key has no translation, the key itself is shown, so an untranslated
                 ' "Save" displays as "Save".
-                Dim myValue As String = mySettings.GetValue("Translate", Val)
-                Return IIf((myValue = ""), Val, myValue)
+                Dim myValue As String = mySettings.GetValue("Translate", Key)
+                Return IIf((myValue = ""), Key, myValue)
             End Get
         End Property
         '
